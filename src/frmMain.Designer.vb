@@ -1,0 +1,63 @@
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents lstLog As System.Windows.Forms.ListBox
+    Friend WithEvents panPostgreSQL As System.Windows.Forms.Panel
+    Friend WithEvents txtNpgSQLPort As System.Windows.Forms.TextBox
+    Friend WithEvents Label19 As System.Windows.Forms.Label
+    Friend WithEvents txtNpgSQLDbName As System.Windows.Forms.TextBox
+    Friend WithEvents txtNpgSQLPassword As System.Windows.Forms.TextBox
+    Friend WithEvents txtNpgSQLUserName As System.Windows.Forms.TextBox
+    Friend WithEvents txtNpgSQLHostName As System.Windows.Forms.TextBox
+    Friend WithEvents Label20 As System.Windows.Forms.Label
+    Friend WithEvents Label21 As System.Windows.Forms.Label
+    Friend WithEvents Label22 As System.Windows.Forms.Label
+    Friend WithEvents Label23 As System.Windows.Forms.Label
+    Friend WithEvents Label24 As System.Windows.Forms.Label
+    Friend WithEvents cmdPostgreSQLClear As System.Windows.Forms.Button
+    Friend WithEvents cmdPostgreSQLOpenDBlist As System.Windows.Forms.Button
+    Friend WithEvents cmdPostgreSQLConnect As System.Windows.Forms.Button
+    Friend WithEvents lstDbList As System.Windows.Forms.ListBox
+    Friend WithEvents objStatus As System.Windows.Forms.StatusStrip
+    Friend WithEvents objProgressBar As System.Windows.Forms.ToolStripProgressBar
+    Friend WithEvents lblMessageStatus As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents lblMessage As System.Windows.Forms.Label
+    Friend WithEvents cmdClose As System.Windows.Forms.Button
+    Friend WithEvents panTableInfo As System.Windows.Forms.Panel
+    Friend WithEvents cmdSearch As System.Windows.Forms.Button
+    Friend WithEvents objGrid As System.Windows.Forms.DataGridView
+    Friend WithEvents cmdDisConnect As System.Windows.Forms.Button
+    Friend WithEvents cmdUpdate As System.Windows.Forms.Button
+    Friend WithEvents objGridM As System.Windows.Forms.DataGridView
+    Friend WithEvents txtStartValue As System.Windows.Forms.TextBox
+    Friend WithEvents lblStartValue As System.Windows.Forms.Label
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents txtIntervalNum As System.Windows.Forms.TextBox
+    Friend WithEvents cmbIntervalType As System.Windows.Forms.ComboBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents txtRowNo As System.Windows.Forms.TextBox
+    Friend WithEvents txtOID As System.Windows.Forms.TextBox
+    Friend WithEvents cmdMin As System.Windows.Forms.Button
+    Friend WithEvents cmdDDL As System.Windows.Forms.Button
+    Friend WithEvents panDDL As System.Windows.Forms.Panel
+    Friend WithEvents cmdCloseDDL As System.Windows.Forms.Button
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents objToolTip As System.Windows.Forms.ToolTip
+    Friend WithEvents txtPeriodNum As System.Windows.Forms.TextBox
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents cmdDDLCleate As System.Windows.Forms.Button
+    Friend WithEvents cmdUnSelectAll As System.Windows.Forms.Button
+    Friend WithEvents cmdSelectAll As System.Windows.Forms.Button
+    Friend WithEvents lstTables As System.Windows.Forms.CheckedListBox
+    Friend WithEvents lstLogCreate As System.Windows.Forms.ListBox
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents chkUnderCreate As System.Windows.Forms.CheckBox
+    Friend WithEvents chkDDLCreateServer As System.Windows.Forms.CheckBox
+    Friend WithEvents cmdCopy As System.Windows.Forms.Button
+    Friend WithEvents txtDDLCreateLogFile As System.Windows.Forms.TextBox
+    Friend WithEvents cmdOpenDDLFileLog As System.Windows.Forms.Button
+    Friend WithEvents cmdDDLDirectOK As System.Windows.Forms.Button
+    Friend WithEvents cmdExcel As System.Windows.Forms.Button
+    Friend WithEvents chkStartYMDInput As System.Windows.Forms.CheckBox
+
+End Class
