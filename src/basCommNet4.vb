@@ -19,4 +19,11 @@ Module basCommNet4
         Return strRet
     End Function
 
+    ''' <summary>
+    ''' フォルダとファイル名を、このプラットフォームの区切り文字でつなぐ
+    ''' </summary>
+    Public Function pAdd_PathFileNet(strPath As String, strFile As String) As String
+        Return System.IO.Path.Combine(strPath, strFile)
+    End Function
+
 End Module

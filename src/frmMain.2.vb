@@ -344,11 +344,7 @@ cmdOpenDDLFileLog_Click_Exit:
         If Me.lstDbList.Items.Count = 0 Then Exit Sub
         If Me.lstDbList.SelectedIndex = -1 Then Exit Sub
 
-        Call pGetDbListBoxSelect(Me.lstDbList, Me.txtNpgSQLHostName,
-                                    Me.txtNpgSQLDbName,
-                                    Me.txtNpgSQLUserName,
-                                    Me.txtNpgSQLPassword,
-                                    Me.txtNpgSQLPort)
+        Call SetDbListToTextBox()
         Me.txtNpgSQLHostName.Focus()
         Me.lstDbList.Visible = False
 
@@ -536,10 +532,10 @@ ObjGriEvents_Exit:
 
 #Region "「DBに直接書き込み」チェックボックス(chkDDLCreateServer)チェック状態変更"
     Private Sub chkDDLCreateServer_CheckedChanged(sender As Object, e As EventArgs) Handles chkDDLCreateServer.CheckedChanged
-        If Me.chkUnderCreate.Checked = True Then
-            Me.chkUnderCreate.BackColor = Color.LightGreen
+        If Me.chkDDLCreateServer.Checked = True Then
+            Me.chkDDLCreateServer.BackColor = Color.LightGreen
         Else
-            Me.chkUnderCreate.BackColor = Me.panDDL.BackColor
+            Me.chkDDLCreateServer.BackColor = Me.panDDL.BackColor
         End If
     End Sub
 #End Region

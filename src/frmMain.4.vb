@@ -878,6 +878,7 @@ Partial Public Class frmMain
                     Continue For
                 End If
 
+                pLoopInfo.intRowNo = intRowNO
                 pLoopInfo.lngOID = pIn2Number(Me.objGrid.Item(0, intRowNO).Value)
                 pLoopInfo.strTableName = pIn2String(Me.objGrid.Item(1, intRowNO).Value, False, "", False) 'テーブル名称
                 pLoopInfo.strDBField_Name = pIn2String(Me.objGrid.Item(2, intRowNO).Value, False, "", False) 'パーティションキーの項目

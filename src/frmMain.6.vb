@@ -227,4 +227,90 @@ Partial Public Class frmMain
 
     End Sub
 
+    ''' <summary>
+    ''' Writes the table list (objGrid's visible columns) and every table's partitions to an .xlsx
+    ''' file on the desktop, then opens it. The partitions are read by moving objGrid's current row
+    ''' through every table, so that RowEnter fills objGridM; mbolPutExcel is True only during that
+    ''' walk.
+    ''' </summary>
+    Private Function PutExcel() As eRetCode
+        PutExcel = eRetCode.failed
+
+        Dim strFileName As String = "partitionList_" & Now.ToString("yyyyMMdd_HHmmss") & ".xlsx"
+        Dim strExcelFile As String = pAdd_PathFileNet(pGetPath2DeskTop(), strFileName)
+        Dim intRowCurr As Integer = Me.objGrid.CurrentCell.RowIndex
+        Dim intRowTable As Integer = 1
+        Dim intRowPart As Integer = 1
+        Dim intRowFrom As Integer = 0
+        Dim strMSG As String = ""
+
+        Try
+            Using objBook As New ClosedXML.Excel.XLWorkbook
+                PutExcelGrid(objBook.Worksheets.Add("TABLE"), objGrid, intRowTable, 1)
+
+                Dim objSheetPart As ClosedXML.Excel.IXLWorksheet = objBook.Worksheets.Add("PARTITION")
+                objSheetPart.Cell(1, 1).Value = "PARENT_TABLE"
+                mbolPutExcel = True
+                For intRow As Integer = 0 To Me.objGrid.RowCount - 1
+                    Me.objGrid.CurrentCell = Me.objGrid.Item(1, intRow)
+                    intRowFrom = Math.Max(intRowPart, 2)
+                    PutExcelGrid(objSheetPart, objGridM, intRowPart, 2)
+                    For intRowOut As Integer = intRowFrom To intRowPart - 1
+                        objSheetPart.Cell(intRowOut, 1).Value = pIn2String(Me.objGrid.Item(1, intRow).Value)
+                    Next
+                Next
+
+                objBook.SaveAs(strExcelFile)
+            End Using
+            PutExcel = eRetCode.ok
+
+        Catch ex As Exception
+            strMSG = "PutExcel.でエラーがありました."
+            strMSG &= vbCrLf & " " & ex.Message
+            If mbolAutoRun = True Then
+            Else
+                MessageBox.Show(Me, strMSG, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            End If
+            Call AddLog(strMSG.Replace(vbCrLf, ""), True, True)
+        Finally
+            mbolPutExcel = False
+            Me.objGrid.CurrentCell = Me.objGrid.Item(1, intRowCurr)
+        End Try
+
+        If PutExcel = eRetCode.ok Then
+            pOpenExplorer(strExcelFile)
+        End If
+
+    End Function
+
+    ''' <summary>
+    ''' Writes the visible columns of a grid from column intColFrom on, with the header in row 1
+    ''' when intRowOut is still 1. intRowOut comes back as the next free row.
+    ''' </summary>
+    Private Sub PutExcelGrid(objSheet As ClosedXML.Excel.IXLWorksheet, objGridOut As DataGridView,
+                             ByRef intRowOut As Integer, intColFrom As Integer)
+        Dim intCol As Integer = intColFrom
+
+        If intRowOut = 1 Then
+            For Each column As DataGridViewColumn In objGridOut.Columns
+                If column.Visible Then
+                    objSheet.Cell(1, intCol).Value = column.HeaderText.Replace(vbNewLine, " ")
+                    intCol += 1
+                End If
+            Next
+            intRowOut = 2
+        End If
+
+        For Each row As DataGridViewRow In objGridOut.Rows
+            intCol = intColFrom
+            For Each column As DataGridViewColumn In objGridOut.Columns
+                If column.Visible Then
+                    objSheet.Cell(intRowOut, intCol).Value = pIn2String(row.Cells(column.Index).Value)
+                    intCol += 1
+                End If
+            Next
+            intRowOut += 1
+        Next
+    End Sub
+
 End Class

@@ -1,0 +1,138 @@
+Imports System.Reflection
+Imports velraTra
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Drives frmMain as a user does, against a test database on the PostgreSQL that .ci/run starts
+''' (127.0.0.1:5432, postgres/postgres).
+''' </summary>
+Module Driver
+
+    Public Const Host As String = "127.0.0.1"
+    Public Const Password As String = "postgres"
+    Public Const TestDb As String = "velratra_test"
+    Public ReadOnly AppDir As String = IO.Path.GetDirectoryName(GetType(frmMain).Assembly.Location)
+
+    ''' <summary>First day of the month that is n months from this one, as yyyy-MM-dd.</summary>
+    Public Function Month(n As Integer) As String
+        Return New Date(Today.Year, Today.Month, 1).AddMonths(n).ToString("yyyy-MM-dd")
+    End Function
+
+    ''' <summary>
+    ''' A new test database with the shipped schema and four partitioned tables: sales (date key,
+    ''' two monthly children ending last month), sales_archive (same key, no children), events
+    ''' (timestamptz key of the same name, one yearly child) and orders (integer key, one child).
+    ''' </summary>
+    Public Sub CreateTestDb()
+        Exec("postgres", "DROP DATABASE IF EXISTS " & TestDb & " WITH (FORCE)", "CREATE DATABASE " & TestDb)
+        Exec(TestDb, IO.File.ReadAllText(IO.Path.Combine(AppDir, "_M_PARTITION_INFO.sql")),
+             "CREATE TABLE sales (id int, sold_on date) PARTITION BY RANGE (sold_on)",
+             $"CREATE TABLE sales_{Month(-3).Replace("-", "")} PARTITION OF sales FOR VALUES FROM ('{Month(-3)}') TO ('{Month(-2)}')",
+             $"CREATE TABLE sales_{Month(-2).Replace("-", "")} PARTITION OF sales FOR VALUES FROM ('{Month(-2)}') TO ('{Month(-1)}')",
+             "CREATE TABLE sales_archive (id int, sold_on date) PARTITION BY RANGE (sold_on)",
+             "CREATE TABLE events (id int, sold_on timestamptz) PARTITION BY RANGE (sold_on)",
+             $"CREATE TABLE events_{Today.Year - 1}0101 PARTITION OF events FOR VALUES FROM ('{Today.Year - 1}-01-01') TO ('{Today.Year}-01-01')",
+             "CREATE TABLE orders (id int, order_no int) PARTITION BY RANGE (order_no)",
+             "CREATE TABLE orders_000000 PARTITION OF orders FOR VALUES FROM (0) TO (1000)")
+    End Sub
+
+    Public Sub Exec(db As String, ParamArray sql() As String)
+        Using conn As New Npgsql.NpgsqlConnection(ConnString(db))
+            conn.Open()
+            For Each s In sql
+                Using cmd As New Npgsql.NpgsqlCommand(s, conn)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>The rows of a query in the test database, each row's columns joined with "|".</summary>
+    Public Function Query(sql As String) As List(Of String)
+        Dim rows As New List(Of String)
+        Using conn As New Npgsql.NpgsqlConnection(ConnString(TestDb))
+            conn.Open()
+            Using cmd As New Npgsql.NpgsqlCommand(sql, conn), dr = cmd.ExecuteReader()
+                While dr.Read()
+                    rows.Add(String.Join("|", Enumerable.Range(0, dr.FieldCount).Select(Function(i) dr(i).ToString())))
+                End While
+            End Using
+        End Using
+        Return rows
+    End Function
+
+    Private Function ConnString(db As String) As String
+        Return $"Host={Host};Port=5432;Username=postgres;Password={Password};Database={db}"
+    End Function
+
+    ''' <summary>Removes the settings and logs that an earlier run left beside the program.</summary>
+    Public Sub ResetAppFolders()
+        For Each folder In {"Setting", "Log"}
+            If IO.Directory.Exists(IO.Path.Combine(AppDir, folder)) Then IO.Directory.Delete(IO.Path.Combine(AppDir, folder), True)
+        Next
+    End Sub
+
+    Public Function OpenForm() As frmMain
+        Dim f As New frmMain
+        f.Show()
+        Pump()
+        Return f
+    End Function
+
+    ''' <summary>Opens the window and connects to the test database through the connection panel.</summary>
+    Public Function OpenConnected() As frmMain
+        Dim f = OpenForm()
+        Assert.Empty(Connect(f))
+        Return f
+    End Function
+
+    Public Function Connect(f As frmMain, Optional host As String = Driver.Host, Optional pass As String = Password) As List(Of String)
+        f.txtNpgSQLHostName.Text = host
+        f.txtNpgSQLPort.Text = "5432"
+        f.txtNpgSQLUserName.Text = "postgres"
+        f.txtNpgSQLPassword.Text = pass
+        f.txtNpgSQLDbName.Text = TestDb
+        Return Answer(Sub() f.cmdPostgreSQLConnect.PerformClick())
+    End Function
+
+    Public Sub Pump(Optional ms As Integer = 300)
+        Dim until = Now.AddMilliseconds(ms)
+        Do
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop While Now < until
+    End Sub
+
+    ''' <summary>
+    ''' Runs act and answers each message box it shows with the next reply (OK once none is left);
+    ''' returns the boxes' texts.
+    ''' </summary>
+    Public Function Answer(act As Action, ParamArray replies() As DialogResult) As List(Of String)
+        Dim texts As New List(Of String)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                For Each box In Application.OpenForms.Cast(Of Form).ToList()
+                    If box.Modal AndAlso box.DialogResult = DialogResult.None AndAlso Not TypeOf box Is frmMain Then
+                        texts.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
+                        box.DialogResult = If(texts.Count <= replies.Length, replies(texts.Count - 1), DialogResult.OK)
+                    End If
+                Next
+            End Sub
+        timer.Start()
+        Try
+            act()
+            Pump(100)
+        Finally
+            timer.Dispose()
+        End Try
+        Return texts
+    End Function
+
+    ''' <summary>The text of a grid row's cells, joined with "|".</summary>
+    Public Function RowText(grid As DataGridView, row As Integer) As String
+        Return String.Join("|", grid.Rows(row).Cells.Cast(Of DataGridViewCell).Select(Function(c) If(c.Value, "").ToString()))
+    End Function
+
+End Module
