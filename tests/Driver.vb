@@ -25,6 +25,7 @@ Module Driver
     ''' (timestamptz key of the same name, one yearly child) and orders (integer key, one child).
     ''' </summary>
     Public Sub CreateTestDb()
+        Npgsql.NpgsqlConnection.ClearAllPools()
         Exec("postgres", "DROP DATABASE IF EXISTS " & TestDb & " WITH (FORCE)", "CREATE DATABASE " & TestDb)
         Exec(TestDb, IO.File.ReadAllText(IO.Path.Combine(AppDir, "_M_PARTITION_INFO.sql")),
              "CREATE TABLE sales (id int, sold_on date) PARTITION BY RANGE (sold_on)",
@@ -63,7 +64,7 @@ Module Driver
     End Function
 
     Private Function ConnString(db As String) As String
-        Return $"Host={Host};Port=5432;Username=postgres;Password={Password};Database={db}"
+        Return $"Host={Host};Port=5432;Username=postgres;Password={Password};Database={db};Pooling=false"
     End Function
 
     ''' <summary>Removes the settings and logs that an earlier run left beside the program.</summary>
@@ -73,7 +74,14 @@ Module Driver
         Next
     End Sub
 
+    ''' <summary>
+    ''' Opens the window with no saved settings, after disposing of any window a failed test left open.
+    ''' </summary>
     Public Function OpenForm() As frmMain
+        For Each leftOpen In Application.OpenForms.OfType(Of frmMain).ToList()
+            leftOpen.Dispose()
+        Next
+        ResetAppFolders()
         Dim f As New frmMain
         f.Show()
         Pump()
@@ -128,6 +136,28 @@ Module Driver
             timer.Dispose()
         End Try
         Return texts
+    End Function
+
+    ''' <summary>Clicks the grid row of a table, as a user selects it.</summary>
+    Public Function SelectTable(f As frmMain, table As String) As Integer
+        Dim row = f.objGrid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(1).Value) = table).Index
+        f.objGrid.CurrentCell = f.objGrid.Item(1, row)
+        Pump(100)
+        Return row
+    End Function
+
+    ''' <summary>Raises a mouse event such as Click or DoubleClick on a control, as the user's mouse does.</summary>
+    Public Sub Raise(ctl As Control, eventName As String)
+        ctl.GetType().GetMethod("On" & eventName, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {GetType(EventArgs)}, Nothing).Invoke(ctl, {EventArgs.Empty})
+        Pump(100)
+    End Sub
+
+    ''' <summary>Enters a table's settings in the boxes and presses 反映; returns the messages shown.</summary>
+    Public Function Apply(f As frmMain, start As String, type As String, num As String) As List(Of String)
+        If Not f.txtStartValue.ReadOnly Then f.txtStartValue.Text = start
+        f.cmbIntervalType.SelectedItem = type
+        f.txtIntervalNum.Text = num
+        Return Answer(Sub() f.cmdUpdate.PerformClick())
     End Function
 
     ''' <summary>The text of a grid row's cells, joined with "|".</summary>

@@ -9,7 +9,6 @@ Public Class StartTests
     ''' </summary>
     <Fact>
     Public Sub StartRestoresWhatTheLastSessionSaved()
-        ResetAppFolders()
         CreateTestDb()
         Dim f = OpenConnected()
         f.txtPeriodNum.Text = "6"
