@@ -75,13 +75,14 @@ Module Driver
     End Sub
 
     ''' <summary>
-    ''' Opens the window with no saved settings, after disposing of any window a failed test left open.
+    ''' Opens the window (with no saved settings unless they are kept), after disposing of any
+    ''' window a failed test left open.
     ''' </summary>
-    Public Function OpenForm() As frmMain
+    Public Function OpenForm(Optional keepSettings As Boolean = False) As frmMain
         For Each leftOpen In Application.OpenForms.OfType(Of frmMain).ToList()
             leftOpen.Dispose()
         Next
-        ResetAppFolders()
+        If Not keepSettings Then ResetAppFolders()
         Dim f As New frmMain
         f.Show()
         Pump()
@@ -136,6 +137,34 @@ Module Driver
             timer.Dispose()
         End Try
         Return texts
+    End Function
+
+    ''' <summary>
+    ''' Puts a recording explorer.exe first on PATH, in place of stubs/explorer.exe: each path that
+    ''' the program opens is appended to this file.
+    ''' </summary>
+    Private ReadOnly ExplorerLog As String = PutRecordingExplorerOnPath()
+
+    Private Function PutRecordingExplorerOnPath() As String
+        Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "velratra-explorer")
+        Dim script = IO.Path.Combine(folder, "explorer.exe")
+        IO.Directory.CreateDirectory(folder)
+        IO.File.WriteAllText(script, $"#!/bin/sh{vbLf}echo ""$1"" >> ""{folder}/calls""{vbLf}")
+        Process.Start("chmod", "+x " & script).WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", folder & IO.Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+        Return IO.Path.Combine(folder, "calls")
+    End Function
+
+    ''' <summary>Runs act and returns the paths it opened with explorer.exe.</summary>
+    Public Function Opened(act As Action) As String()
+        IO.File.Delete(ExplorerLog)
+        act()
+        For wait = 1 To 50
+            If IO.File.Exists(ExplorerLog) Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Threading.Thread.Sleep(100)
+        Return If(IO.File.Exists(ExplorerLog), IO.File.ReadAllLines(ExplorerLog), {})
     End Function
 
     ''' <summary>Clicks the grid row of a table, as a user selects it.</summary>
