@@ -28,8 +28,7 @@ Public Class CreateTests
     <Fact>
     Public Sub CreateInFileModeWritesTheSqlFile()
         Dim f = OpenConnected()
-        SelectTable(f, "sales")
-        Assert.Empty(Apply(f, "", "Month", "1"))
+        Register(f, "sales", "Month", "1")
         f.cmdDDL.PerformClick()
         f.txtPeriodNum.Text = "1"
         Assert.Equal({"処理対象が選択されていません."}, Answer(Sub() f.cmdDDLCleate.PerformClick()))
@@ -65,12 +64,9 @@ Public Class CreateTests
     <Fact>
     Public Sub CreateDirectlyInTheDatabase()
         Dim f = OpenConnected()
-        SelectTable(f, "sales")
-        Assert.Empty(Apply(f, "", "Month", "1"))
-        SelectTable(f, "events")
-        Assert.Empty(Apply(f, "", "Year", "1"))
-        SelectTable(f, "orders")
-        Assert.Empty(Apply(f, "", "Number", "500"))
+        Register(f, "sales", "Month", "1")
+        Register(f, "events", "Year", "1")
+        Register(f, "orders", "Number", "500")
         f.cmdDDL.PerformClick()
         f.txtPeriodNum.Text = "2"
         IO.File.Delete(SqlFile)
@@ -158,8 +154,7 @@ Public Class CreateTests
     <Fact>
     Public Sub UnattendedRunCreatesPartitionsAndCloses()
         Dim f = OpenConnected()
-        SelectTable(f, "sales")
-        Assert.Empty(Apply(f, "", "Month", "1"))
+        Register(f, "sales", "Month", "1")
         f.txtPeriodNum.Text = "1"
         f.chkDDLCreateServer.Checked = False
         f.Close()

@@ -189,6 +189,12 @@ Module Driver
         Return Answer(Sub() f.cmdUpdate.PerformClick())
     End Function
 
+    ''' <summary>Selects a table and presses 反映 with its interval, keeping the start the DB gives; no message may show.</summary>
+    Public Sub Register(f As frmMain, table As String, type As String, num As String)
+        SelectTable(f, table)
+        Assert.Empty(Apply(f, "", type, num))
+    End Sub
+
     ''' <summary>The text of a grid row's cells, joined with "|".</summary>
     Public Function RowText(grid As DataGridView, row As Integer) As String
         Return String.Join("|", grid.Rows(row).Cells.Cast(Of DataGridViewCell).Select(Function(c) If(c.Value, "").ToString()))

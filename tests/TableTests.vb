@@ -110,8 +110,7 @@ Public Class TableTests
     <Fact>
     Public Sub CopyGoesToUnregisteredTablesWithTheSameKey()
         Dim f = OpenConnected()
-        SelectTable(f, "sales")
-        Assert.Empty(Apply(f, "", "Month", "1"))
+        Register(f, "sales", "Month", "1")
         SelectTable(f, "orders")
         SelectTable(f, "sales")
         Assert.True(f.cmdCopy.Visible)
@@ -130,8 +129,7 @@ Public Class TableTests
     <Fact>
     Public Sub UnlockButtonsToggleTheLockedBoxes()
         Dim f = OpenConnected()
-        SelectTable(f, "sales")
-        Assert.Empty(Apply(f, "", "Month", "1"))
+        Register(f, "sales", "Month", "1")
         Exec(TestDb, "UPDATE _m_partition_info SET create_ok_flg = 1")
         f.cmdSearch.PerformClick()
         Pump()
