@@ -730,7 +730,7 @@ Partial Public Class frmMain
                 strSql = strSql & "    FROM _M_PARTITION_INFO"
                 strSql = strSql & "    GROUP BY table_name "
                 strSql = strSql & " ) as m"
-                strSql = strSql & "    ON c.relname = m.table_name "
+                strSql = strSql & "    ON UPPER(c.relname) = m.table_name "
                 ' GROUP BY collapses duplicate stored names, so each parent table appears at most
                 ' once.
                 strSql = strSql & " WHERE  c.relkind = 'p' "

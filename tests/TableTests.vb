@@ -151,16 +151,21 @@ Public Class TableTests
         f.Dispose()
     End Sub
 
+    ''' <summary>再読込 lists a new table and keeps the settings of a table recreated under a new OID; then DB切断 and クリア.</summary>
     <Fact>
     Public Sub ReloadDisconnectAndClear()
         Dim f = OpenConnected()
+        Register(f, "sales", "Month", "2")
         f.cmdDDL.PerformClick()
-        Exec(TestDb, "CREATE TABLE notes (id int, made_on date) PARTITION BY RANGE (made_on)")
+        Exec(TestDb, "CREATE TABLE notes (id int, made_on date) PARTITION BY RANGE (made_on)",
+             "DROP TABLE sales", "CREATE TABLE sales (id int, sold_on date) PARTITION BY RANGE (sold_on)")
         f.cmdSearch.PerformClick()
         Pump()
         Assert.False(f.panDDL.Visible)
         Assert.Equal(5, f.objGrid.RowCount)
         Assert.Equal(5, f.lstTables.Items.Count)
+        SelectTable(f, "sales")
+        Assert.Equal({"Month", "2"}, {f.cmbIntervalType.Text, f.txtIntervalNum.Text})
 
         f.cmdDisConnect.PerformClick()
         Assert.Equal(ConnectionState.Closed, basPostgreSQLPartition.pNpgConn.State)
