@@ -539,16 +539,16 @@ Partial Public Class frmMain
                             End If
                         End If
 
-                        ' This is the catch-up count: the whole months or years from the start
-                        ' date to today are added to the loop. With a start of 2024/01/01, today
-                        ' 2024/04/10, Month type and a period number of 6, it gives 3, and the
-                        ' loop makes ten children.
+                        ' This is the catch-up count: the whole intervals (of the interval number
+                        ' of months or years) from the start date to today are added to the loop.
+                        ' With a start of 2024/01/01, today 2024/04/10, Month type, interval 1 and
+                        ' a period number of 6, it gives 3, and the loop makes ten children.
                         If datStartYMD > datPartitionStart Then
                             Select Case inft1.strINPIntervalType
                                 Case mMSG_TYPE_MONTH
-                                    lngStartYMDInActualCreatNum = DateDiff(DateInterval.Month, datPartitionStart, datStartYMD, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+                                    lngStartYMDInActualCreatNum = Fix(DateDiff(DateInterval.Month, datPartitionStart, datStartYMD, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) / dblPeriodNumKEISAN)
                                 Case mMSG_TYPE_YEAR
-                                    lngStartYMDInActualCreatNum = DateDiff(DateInterval.Year, datPartitionStart, datStartYMD, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+                                    lngStartYMDInActualCreatNum = Fix(DateDiff(DateInterval.Year, datPartitionStart, datStartYMD, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) / dblPeriodNumKEISAN)
                                 Case mMSG_TYPE_NUMBER
                                     '算数の差は求めない
                             End Select
@@ -591,8 +591,8 @@ Partial Public Class frmMain
                                         ' Both bounds are moved to the first of the month. With a
                                         ' start of 2024/01/15, width 1 and step 2, this gives
                                         ' 2024-03-01 to 2024-04-01 and the name TABLE_20240301.
-                                        toDayMonthOne = CDate(DateAdd(DateInterval.Month, CInt(intRepeat1), datPartitionStart).ToString("yyyy/MM") & "/01")
-                                        datPartitionTo = CDate(DateAdd(DateInterval.Month, intRepeat1 + dblPeriodNumKEISAN, datPartitionStart).ToString("yyyy/MM") & "/01")
+                                        toDayMonthOne = CDate(DateAdd(DateInterval.Month, CInt(intRepeat1 * dblPeriodNumKEISAN), datPartitionStart).ToString("yyyy/MM") & "/01")
+                                        datPartitionTo = CDate(DateAdd(DateInterval.Month, (intRepeat1 + 1) * dblPeriodNumKEISAN, datPartitionStart).ToString("yyyy/MM") & "/01")
                                         If Not bolFieldDate Then
                                             sTableKeyFrom = toDayMonthOne.ToString("yyyyMMdd")
                                             sTableKeyTo = datPartitionTo.ToString("yyyyMMdd")
@@ -602,8 +602,8 @@ Partial Public Class frmMain
                                         End If
                                         sTableName_Partition_Child = inft1.strTableName & "_" & toDayMonthOne.ToString("yyyyMMdd")
                                     Case mMSG_TYPE_YEAR
-                                        toDayMonthOne = CDate(DateAdd(DateInterval.Year, CInt(intRepeat1), datPartitionStart).ToString("yyyy") & "/01/01")
-                                        datPartitionTo = CDate(DateAdd(DateInterval.Year, intRepeat1 + dblPeriodNumKEISAN, datPartitionStart).ToString("yyyy") & "/01/01")
+                                        toDayMonthOne = CDate(DateAdd(DateInterval.Year, CInt(intRepeat1 * dblPeriodNumKEISAN), datPartitionStart).ToString("yyyy") & "/01/01")
+                                        datPartitionTo = CDate(DateAdd(DateInterval.Year, (intRepeat1 + 1) * dblPeriodNumKEISAN, datPartitionStart).ToString("yyyy") & "/01/01")
                                         If Not bolFieldDate Then
                                             sTableKeyFrom = toDayMonthOne.ToString("yyyyMMdd")
                                             sTableKeyTo = datPartitionTo.ToString("yyyyMMdd")

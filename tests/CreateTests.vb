@@ -57,9 +57,9 @@ Public Class CreateTests
     End Sub
 
     ''' <summary>
-    ''' Direct mode creates the children of Month, Year and Number tables in PostgreSQL, logs and
-    ''' counts a failing statement while the rest go on, updates the counters and writes the logs
-    ''' that 処理ログ opens.
+    ''' Direct mode creates the children of Month (one and two months wide), Year and Number tables
+    ''' in PostgreSQL, logs and counts a failing statement while the rest go on, updates the
+    ''' counters and writes the logs that 処理ログ opens.
     ''' </summary>
     <Fact>
     Public Sub CreateDirectlyInTheDatabase()
@@ -67,11 +67,13 @@ Public Class CreateTests
         Register(f, "sales", "Month", "1")
         Register(f, "events", "Year", "1")
         Register(f, "orders", "Number", "500")
+        SelectTable(f, "sales_archive")
+        Assert.Empty(Apply(f, Month(-5), "Month", "2"))
         f.cmdDDL.PerformClick()
         f.txtPeriodNum.Text = "2"
         IO.File.Delete(SqlFile)
         f.chkDDLCreateServer.Checked = True
-        Check(f, "sales", "events", "orders")
+        Check(f, "sales", "events", "orders", "sales_archive")
 
         Dim texts As List(Of String) = Nothing
         Dim errorLog = Assert.Single(Opened(Sub() texts = Answer(Sub() f.cmdDDLCleate.PerformClick(), DialogResult.Yes, DialogResult.Yes)))
@@ -81,14 +83,16 @@ Public Class CreateTests
         Dim children = Query("SELECT c.relname FROM pg_inherits i JOIN pg_class c ON c.oid = i.inhrelid ORDER BY 1")
         Assert.Equal(Enumerable.Range(Today.Year, 3).Select(Function(y) $"events_{y}0101"), children.Where(Function(c) c.StartsWith("events_") AndAlso c > $"events_{Today.Year - 1}0101"))
         Assert.Equal({"orders_000000", "orders_001000"}, children.Where(Function(c) c.StartsWith("orders_")))
-        Assert.Equal(Enumerable.Range(-3, 6).Select(Function(m) "sales_" & Month(m).Replace("-", "")), children.Where(Function(c) c.StartsWith("sales_")))
-        Assert.Equal({"EVENTS|1|3", "ORDERS|1|1", "SALES|1|4"}, Query("SELECT upper(table_name), create_ok_flg, create_count FROM _m_partition_info ORDER BY 1"))
-        Assert.Equal(Query("SELECT count(*) FROM _m_partition_info WHERE create_ymd IS NOT NULL"), {"3"})
+        Assert.Equal(Enumerable.Range(-3, 6).Select(Function(m) "sales_" & Month(m).Replace("-", "")), children.Where(Function(c) c.StartsWith("sales_2")))
+        Assert.Equal({-5, -3, -1, 1, 3}.Select(Function(m) "sales_archive_" & Month(m).Replace("-", "")), children.Where(Function(c) c.StartsWith("sales_archive_")))
+        Assert.Equal($"FOR VALUES FROM ('{Month(3)}') TO ('{Month(5)}')", Query($"SELECT pg_get_expr(relpartbound, oid) FROM pg_class WHERE relname = 'sales_archive_{Month(3).Replace("-", "")}'").Single())
+        Assert.Equal({"EVENTS|1|3", "ORDERS|1|1", "SALES|1|4", "SALES_ARCHIVE|1|5"}, Query("SELECT upper(table_name), create_ok_flg, create_count FROM _m_partition_info ORDER BY 1"))
+        Assert.Equal(Query("SELECT count(*) FROM _m_partition_info WHERE create_ymd IS NOT NULL"), {"4"})
 
         Assert.Equal(errorLog, f.txtDDLCreateLogFile.Text)
         Dim errorLines = IO.File.ReadAllLines(errorLog)
         Assert.Contains(errorLines, Function(l) l.StartsWith("[ERROR] : --> ERROR : ") AndAlso l.Contains("orders_000500"))
-        Assert.Contains("PARTITION TABLEを 8 テーブル追加しました.", errorLines)
+        Assert.Contains("PARTITION TABLEを 13 テーブル追加しました.", errorLines)
         Assert.Contains("[ERROR] : 処理エラーがありました.1 件 ", errorLines)
         Dim sqlLog = Assert.Single(IO.Directory.GetFiles(IO.Path.Combine(AppDir, "Log"), "PARTITION_SQL_*.log"))
         Assert.Contains("-- " & Child("orders", "0", "500", "000000"), IO.File.ReadAllLines(sqlLog))
