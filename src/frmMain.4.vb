@@ -919,6 +919,7 @@ Partial Public Class frmMain
                 End If
             Next
 
+            NPGCopyMPARTITON_INFO = eRetCode.ok
             Exit Function
 
         Catch ex As Exception

@@ -197,7 +197,9 @@ Partial Public Class frmMain
         Catch ex As Exception
             strMSG = "putCreateSQL.でエラーがありました."
             strMSG &= vbCrLf & " " & ex.Message
-            MessageBox.Show(Me, strMSG, "確認", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            If mbolAutoRun = False Then
+                MessageBox.Show(Me, strMSG, "確認", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            End If
             AddLog(strMSG.Replace(vbCrLf, ""), True, True)
             bolProgErr = True
         Finally
@@ -209,7 +211,7 @@ Partial Public Class frmMain
             pFileMove(strSQLFile, strSQLFileOK)
         End Try
 
-        If bolProgErr = True Then
+        If bolProgErr = True Or mbolAutoRun = True Then
             Return
         End If
 
