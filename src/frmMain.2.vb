@@ -384,12 +384,14 @@ cmdOpenDDLFileLog_Click_Exit:
             Dim i As Integer = str.IndexOf("[ERROR] : ")
             If i = -1 Or (e.State And DrawItemState.Selected) <> 0 Then
             Else
+                b.Dispose()
                 b = Brushes.Red
                 e.Graphics.FillRectangle(Brushes.LightGray,
                     New RectangleF(e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
             End If
             e.Graphics.DrawString(CType(lstLog.Items(e.Index), String), e.Font,
                     b, New RectangleF(e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
+            If b IsNot Brushes.Red Then b.Dispose()
 
             e.DrawFocusRectangle()
         Catch ex As Exception
@@ -411,12 +413,14 @@ cmdOpenDDLFileLog_Click_Exit:
             If i = -1 Or (e.State And DrawItemState.Selected) <> 0 Then
 
             Else
+                b.Dispose()
                 b = Brushes.Red
                 e.Graphics.FillRectangle(Brushes.LightGray,
                     New RectangleF(e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
             End If
             e.Graphics.DrawString(lstLogCreate.Items(e.Index), e.Font,
                     b, New RectangleF(e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
+            If b IsNot Brushes.Red Then b.Dispose()
 
             e.DrawFocusRectangle()
         Catch ex As Exception

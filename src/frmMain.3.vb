@@ -296,9 +296,9 @@ Partial Public Class frmMain
         Dim strCriteriaItem As String = ""
 
         If lngFontSize = 0 Then lngFontSize = 9
-        grpNewGrC = Me.CreateGraphics
 
         If mbolGridEventsIni = True Then Exit Sub
+        grpNewGrC = Me.CreateGraphics
 
         mbolGridEventsIni = True
         basComm.pDoevents()
@@ -425,6 +425,7 @@ Partial Public Class frmMain
             ' during horizontal scrolling.
             .Columns(1).Frozen = True
         End With
+        grpNewGrC.Dispose()
 
         basComm.pDoevents()
         mbolGridEventsIni = False
@@ -445,9 +446,9 @@ Partial Public Class frmMain
         Dim strCriteriaItem As String = ""
 
         If lngFontSize = 0 Then lngFontSize = 9
-        grpNewGrC = Me.CreateGraphics
 
         If mbolGridEventsIni = True Then Exit Sub
+        grpNewGrC = Me.CreateGraphics
 
         mbolGridEventsIni = True
         basComm.pDoevents()
@@ -546,6 +547,7 @@ Partial Public Class frmMain
             Next
             .Columns(1).Frozen = True
         End With
+        grpNewGrC.Dispose()
 
         basComm.pDoevents()
         mbolGridEventsIni = False
@@ -573,7 +575,7 @@ Partial Public Class frmMain
         Dim strPassword As String = basComm.pIn2String(txtNpgSQLPassword.Text.Trim(), False, "", False)
 
         ' The port tests apply only when the port box has text, so an empty port passes, while a
-        ' value above 99999 or below 0 is rejected. The host is tested with pIsIpAddress only
+        ' value above 65535 or below 1 is rejected. The host is tested with pIsIpAddress only
         ' after every field has been filled.
         Try
 
@@ -585,12 +587,12 @@ Partial Public Class frmMain
                 txtNpgSQLHostName.Focus()
 
                 '   Port
-            ElseIf CDbl(strPort) > 99999 And txtNpgSQLPort.Text.Trim.Length > 0 Then
+            ElseIf CDbl(strPort) > 65535 And txtNpgSQLPort.Text.Trim.Length > 0 Then
                 strErrMsg = "Port.が正しくありません."
                 txtNpgSQLPort.Focus()
 
                 '   Port
-            ElseIf CDbl(strPort) < 0 And txtNpgSQLPort.Text.Trim.Length > 0 Then
+            ElseIf CDbl(strPort) < 1 And txtNpgSQLPort.Text.Trim.Length > 0 Then
                 strErrMsg = "Port.が正しくありません."
                 txtNpgSQLPort.Focus()
 
@@ -671,10 +673,10 @@ Partial Public Class frmMain
         basCommForm.pAddListBoxItem(strDbOpen, lstDbList, True, False, True, False, False, False, True)
 
         '   データベース接続ログ
-        Call AddLog("PostgreSQL.に接続しました.", True, False)
-        ' This line and the one above are written on every call, whatever pNPGDbConnection
-        ' returned.
-        Call AddLog(infDbSetting.strHostName & " : " & infDbSetting.strDBname, False, False)
+        If NPGConnection = basComm.eRetCode.ok Then
+            Call AddLog("PostgreSQL.に接続しました.", True, False)
+            Call AddLog(infDbSetting.strHostName & " : " & infDbSetting.strDBname, False, False)
+        End If
 
     End Function
 

@@ -566,10 +566,12 @@ Partial Public Class frmMain
                                         strMsg = "--> ERROR : 型.期間と入力値に不整合がありました. : " & inft1.strINPIntervalType.ToString
                                         Call pPutLogListBox(strMsg.Replace(vbCrLf, ""), True, lstLogCreate)
                                         intErrCount += 1
+                                        Continue For
                                     Case mMSG_TYPE_YEAR
                                         strMsg = "--> ERROR : 型.期間と入力値に不整合がありました. : " & inft1.strINPIntervalType.ToString
                                         Call pPutLogListBox(strMsg.Replace(vbCrLf, ""), True, lstLogCreate)
                                         intErrCount += 1
+                                        Continue For
                                     Case mMSG_TYPE_NUMBER
                                         If intRepeat1 = 0 Then
                                             sTableKeyFrom = pIn2Number(inft1.strINPValueStart).ToString

@@ -65,6 +65,7 @@ Partial Public Class frmMain
             mbolGridEventsIni = True
             cmdUpdate.Visible = False
         Catch ex As Exception
+            Call AddLog("SetGridCurrRowToTextBox.でエラーがありました. " & ex.Message, True, True)
         End Try
 
         ' Reached after the catch as well, so a failed load never leaves the handlers suppressed.
@@ -94,6 +95,7 @@ Partial Public Class frmMain
             objGrid.Item(COL_I_INTERVAL_NUM_READ, intRowNo).Value = pIn2Number(objGrid.Item(6, intRowNo).Value)
             cmdUpdate.Visible = False
         Catch ex As Exception
+            Call AddLog("SetTextBoxToGridCurrRow.でエラーがありました. " & ex.Message, True, True)
         End Try
 
         Return

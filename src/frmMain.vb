@@ -316,7 +316,7 @@ Partial Public Class frmMain
                 '-----------------------------------------------------------------
 
             Catch ex As Exception
-                ' ↓↓↓ 無処理 ↓↓↓
+                Call AddLog("frmMain_Shown.でエラーがありました. " & ex.Message, True, True)
             End Try
             '-------------------------------------------------------------------
             ' コマンドライン引数 ここまで 
