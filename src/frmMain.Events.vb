@@ -482,7 +482,7 @@ ObjGriEvents_Exit:
             mbolGridEventsIni = True
             If mbolPutExcel = True Then
             Else
-                Me.lblMessageStatus.Text = pIn2String(Me.objGridM.Item(5, e.RowIndex).Value, False, "", False)
+                Me.lblMessageStatus.Text = pIn2String(Me.objGridM.Item(COL_R_EXPRESSION, e.RowIndex).Value, False, "", False)
                 Me.lblMessageStatus.Visible = True
             End If
 
@@ -673,9 +673,9 @@ AutoRunApp_Exit:
 
             rInfTable.intRowNo = intRowNo
             rInfTable.lngOID = pIn2Number(Me.txtOID.Text)
-            rInfTable.strTableName = pIn2String(Me.objGrid.Item(1, intRowNo).Value, False, "", False)
-            rInfTable.strDBField_Name = pIn2String(Me.objGrid.Item(2, intRowNo).Value, False, "", False)
-            rInfTable.strDBField_type = pIn2String(Me.objGrid.Item(3, intRowNo).Value, False, "", False)
+            rInfTable.strTableName = pIn2String(Me.objGrid.Item(COL_I_TABLE_NAME, intRowNo).Value, False, "", False)
+            rInfTable.strDBField_Name = pIn2String(Me.objGrid.Item(COL_I_FIELD_NAME, intRowNo).Value, False, "", False)
+            rInfTable.strDBField_type = pIn2String(Me.objGrid.Item(COL_I_FIELD_TYPE, intRowNo).Value, False, "", False)
 
             rInfTable.strINPValueStart = Me.txtStartValue.Text.Trim
             rInfTable.strINPIntervalType = Me.cmbIntervalType.Text.Trim
@@ -711,7 +711,7 @@ AutoRunApp_Exit:
                     strMsg = "開始値が日付ではありません."
                     Me.txtStartValue.Focus()
                 End If
-            ElseIf Me.cmbIntervalType.Text.Trim = "-" Then
+            ElseIf Me.cmbIntervalType.Text.Trim = mMSG_TYPE_NON Then
                 strMsg = "間隔が未設定です."
                 Me.cmbIntervalType.Focus()
             ElseIf pIn2Number(Me.txtIntervalNum.Text) = 0 Then
@@ -814,8 +814,7 @@ AutoRunApp_Exit:
             For intI = 0 To Me.lstDbList.Items.Count - 1
                 strMsg = Me.lstDbList.Items(intI).ToString
                 ' Each list entry is one tab-separated line. Its field positions come from the
-                ' pINT_NUM_ constants, while the log below uses fixed positions. The password is
-                ' not written to the log.
+                ' pINT_NUM_ constants. The password is not written to the log.
                 strWk = strMsg.Split(CChar(vbTab))
 
                 If strHost = strWk(pINT_NUM_HOSTNAME).Trim.ToUpper Then
@@ -827,10 +826,10 @@ AutoRunApp_Exit:
                         Me.txtNpgSQLPort.Text = strWk(pINT_NUM_PORT).Trim
 
                         strMsg = "自動実行の処理を開始します."
-                        strMsg += vbCrLf & " HOST     : " & strWk(0).Trim
-                        strMsg += vbCrLf & " PORT     : " & strWk(4).Trim
-                        strMsg += vbCrLf & " USER     : " & strWk(1).Trim
-                        strMsg += vbCrLf & " DATABASE : " & strWk(3).Trim
+                        strMsg += vbCrLf & " HOST     : " & strWk(pINT_NUM_HOSTNAME).Trim
+                        strMsg += vbCrLf & " PORT     : " & strWk(pINT_NUM_PORT).Trim
+                        strMsg += vbCrLf & " USER     : " & strWk(pINT_NUM_USERNAME).Trim
+                        strMsg += vbCrLf & " DATABASE : " & strWk(pINT_NUM_DBNAME).Trim
                         Call AddLog(strMsg, True, False)
 
                         ChkDbListAutoRun = eRetCode.ok

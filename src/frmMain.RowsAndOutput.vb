@@ -18,21 +18,21 @@ Partial Public Class frmMain
 
         Try
             txtRowNo.Text = intRowNo.ToString
-            lngOId = CLng(pIn2Number(objGrid.Item(0, intRowNo).Value))
+            lngOId = CLng(pIn2Number(objGrid.Item(COL_I_TABLE_OID, intRowNo).Value))
             txtOID.Text = lngOId.ToString
-            txtStartValue.Text = pIn2String(objGrid.Item(4, intRowNo).Value, False, "", False)
-            strDiff = pIn2String(objGrid.Item(5, intRowNo).Value, False, "", False)
+            txtStartValue.Text = pIn2String(objGrid.Item(COL_I_VALUE_START, intRowNo).Value, False, "", False)
+            strDiff = pIn2String(objGrid.Item(COL_I_INTERVAL_TYPE, intRowNo).Value, False, "", False)
             ' An empty interval type shows "-", the first combo item, which stands for no
             ' interval.
             If strDiff.Length = 0 Then
-                cmbIntervalType.Text = "-"
+                cmbIntervalType.Text = mMSG_TYPE_NON
             Else
                 cmbIntervalType.Text = strDiff
             End If
 
-            txtIntervalNum.Text = pIn2String(objGrid.Item(6, intRowNo).Value, False, "", False)
+            txtIntervalNum.Text = pIn2String(objGrid.Item(COL_I_INTERVAL_NUM, intRowNo).Value, False, "", False)
             ' A non-empty column 9 locks the start value and shows column 7 in its place.
-            If pIn2String(objGrid.Item(9, intRowNo).Value, False, "", False).Length = 0 Then
+            If pIn2String(objGrid.Item(COL_I_PARTITION_DATA_READ, intRowNo).Value, False, "", False).Length = 0 Then
                 txtStartValue.ReadOnly = False
                 txtStartValue.BackColor = Color.White
                 txtStartValue.ForeColor = Color.Black
@@ -40,7 +40,7 @@ Partial Public Class frmMain
                 txtStartValue.ReadOnly = True
                 txtStartValue.BackColor = txtOID.BackColor
                 txtStartValue.ForeColor = txtOID.ForeColor
-                txtStartValue.Text = pIn2String(objGrid.Item(7, intRowNo).Value, False, "", False)
+                txtStartValue.Text = pIn2String(objGrid.Item(COL_I_VALUE_DB_START, intRowNo).Value, False, "", False)
             End If
             If pIn2String(objGrid.Item(COL_I_M_PARTITION_INFO_READ, intRowNo).Value, False, "", False).Length = 0 Then
                 cmdCopy.Visible = False
@@ -78,21 +78,21 @@ Partial Public Class frmMain
 
         lblMessageStatus.Visible = bollblMessage
         Try
-            objGrid.Item(4, intRowNo).Value = pIn2String(txtStartValue.Text, False, "", False)
+            objGrid.Item(COL_I_VALUE_START, intRowNo).Value = pIn2String(txtStartValue.Text, False, "", False)
             If txtStartValue.Enabled = True Then
             Else
-                objGrid.Item(4, intRowNo).Value = txtStartValue.Text.Trim
+                objGrid.Item(COL_I_VALUE_START, intRowNo).Value = txtStartValue.Text.Trim
             End If
-            objGrid.Item(5, intRowNo).Value = cmbIntervalType.Text.Trim
+            objGrid.Item(COL_I_INTERVAL_TYPE, intRowNo).Value = cmbIntervalType.Text.Trim
 
             ' The interval number is stored through pIn2Number, not as the raw text.
-            objGrid.Item(6, intRowNo).Value = pIn2Number(txtIntervalNum.Text)
+            objGrid.Item(COL_I_INTERVAL_NUM, intRowNo).Value = pIn2Number(txtIntervalNum.Text)
 
             ' The read columns 10 to 12 mirror columns 4 to 6, so they are refreshed after every
             ' edit.
-            objGrid.Item(COL_I_VALUE_START_READ, intRowNo).Value = pIn2String(objGrid.Item(4, intRowNo).Value, False, "", False)
-            objGrid.Item(COL_I_INTERVAL_TYPE_READ, intRowNo).Value = pIn2String(objGrid.Item(5, intRowNo).Value, False, "", False)
-            objGrid.Item(COL_I_INTERVAL_NUM_READ, intRowNo).Value = pIn2Number(objGrid.Item(6, intRowNo).Value)
+            objGrid.Item(COL_I_VALUE_START_READ, intRowNo).Value = pIn2String(objGrid.Item(COL_I_VALUE_START, intRowNo).Value, False, "", False)
+            objGrid.Item(COL_I_INTERVAL_TYPE_READ, intRowNo).Value = pIn2String(objGrid.Item(COL_I_INTERVAL_TYPE, intRowNo).Value, False, "", False)
+            objGrid.Item(COL_I_INTERVAL_NUM_READ, intRowNo).Value = pIn2Number(objGrid.Item(COL_I_INTERVAL_NUM, intRowNo).Value)
             cmdUpdate.Visible = False
         Catch ex As Exception
             Call AddLog("SetTextBoxToGridCurrRow.でエラーがありました. " & ex.Message, True, True)
@@ -108,7 +108,7 @@ Partial Public Class frmMain
         ' Sorting stays off so that "-" remains at index 0, the default picked below.
         cmbIntervalType.Sorted = False
 
-        cmbIntervalType.Items.Add("-")
+        cmbIntervalType.Items.Add(mMSG_TYPE_NON)
 
         cmbIntervalType.Items.Add(mMSG_TYPE_MONTH)
         cmbIntervalType.Items.Add(mMSG_TYPE_YEAR)
@@ -134,11 +134,11 @@ Partial Public Class frmMain
             Return
         End If
 
-        txtNpgSQLHostName.Text = strData(0).Trim
-        txtNpgSQLPort.Text = strData(4).Trim
-        txtNpgSQLUserName.Text = strData(1).Trim
-        txtNpgSQLPassword.Text = strData(2).Trim
-        txtNpgSQLDbName.Text = strData(3).Trim
+        txtNpgSQLHostName.Text = strData(pINT_NUM_HOSTNAME).Trim
+        txtNpgSQLPort.Text = strData(pINT_NUM_PORT).Trim
+        txtNpgSQLUserName.Text = strData(pINT_NUM_USERNAME).Trim
+        txtNpgSQLPassword.Text = strData(pINT_NUM_PASSWORD).Trim
+        txtNpgSQLDbName.Text = strData(pINT_NUM_DBNAME).Trim
 
     End Sub
 
@@ -256,11 +256,11 @@ Partial Public Class frmMain
                 objSheetPart.Cell(1, 1).Value = "PARENT_TABLE"
                 mbolPutExcel = True
                 For intRow As Integer = 0 To Me.objGrid.RowCount - 1
-                    Me.objGrid.CurrentCell = Me.objGrid.Item(1, intRow)
+                    Me.objGrid.CurrentCell = Me.objGrid.Item(COL_I_TABLE_NAME, intRow)
                     intRowFrom = Math.Max(intRowPart, 2)
                     PutExcelGrid(objSheetPart, objGridM, intRowPart, 2)
                     For intRowOut As Integer = intRowFrom To intRowPart - 1
-                        objSheetPart.Cell(intRowOut, 1).Value = pIn2String(Me.objGrid.Item(1, intRow).Value)
+                        objSheetPart.Cell(intRowOut, 1).Value = pIn2String(Me.objGrid.Item(COL_I_TABLE_NAME, intRow).Value)
                     Next
                 Next
 
@@ -278,7 +278,7 @@ Partial Public Class frmMain
             Call AddLog(strMSG.Replace(vbCrLf, ""), True, True)
         Finally
             mbolPutExcel = False
-            Me.objGrid.CurrentCell = Me.objGrid.Item(1, intRowCurr)
+            Me.objGrid.CurrentCell = Me.objGrid.Item(COL_I_TABLE_NAME, intRowCurr)
         End Try
 
         If PutExcel = eRetCode.ok Then

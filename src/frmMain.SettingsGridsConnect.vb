@@ -172,9 +172,8 @@ Partial Public Class frmMain
 
         If bolGet = basComm.eGetSave.eGet Then
 
-            ' COL_I_INTERVAL_NUM_READ is 12, so the default period count is 12, the same as the
-            ' fallback below. Changing that column constant changes this default too.
-            txtPeriodNum.Text = COL_I_INTERVAL_NUM_READ
+            ' The default period count is 12, the same as the fallback below.
+            txtPeriodNum.Text = "12"
             chkDDLCreateServer.Checked = False
             chkStartYMDInput.Checked = False
 
@@ -287,15 +286,12 @@ Partial Public Class frmMain
         '   列幅計算用データ
         Const conTestWidth As String = "A"
         Dim grpNewGrC As System.Drawing.Graphics
-        ' COL_I_VALUE_START_READ is 10, so cells use a 10-point font of the form's font family.
-        ' The zero check applies only if that constant becomes 0.
-        Dim lngFontSize As Integer = COL_I_VALUE_START_READ
+        ' Cells use a 10-point font of the form's font family.
+        Dim lngFontSize As Integer = 10
         Dim strArryName() As String
         Dim lngArryCount As Integer
         Dim bolUseArry As Boolean = False
         Dim strCriteriaItem As String = ""
-
-        If lngFontSize = 0 Then lngFontSize = 9
 
         If mbolGridEventsIni = True Then Exit Sub
         grpNewGrC = Me.CreateGraphics
@@ -350,23 +346,23 @@ Partial Public Class frmMain
             .RowHeadersDefaultCellStyle.BackColor = Me.BackColor
 
             '   見出し位置
-            .Columns.Add("COL_" & (0).ToString, "TABLE_ID")
-            .Columns.Add("COL_" & (1).ToString, "TABLE_NAME")
-            .Columns.Add("COL_" & (2).ToString, "FIELD_NAME")
-            .Columns.Add("COL_" & (3).ToString, "TYPE")
-            .Columns.Add("COL_" & (4).ToString, "START" & vbNewLine & "VALUE")
-            .Columns.Add("COL_" & (5).ToString, "INTERVAL" & vbNewLine & "TYPE")
-            .Columns.Add("COL_" & (6).ToString, "INTERVAL" & vbNewLine & "NUM")
-            .Columns.Add("COL_" & (7).ToString, "DB_START" & vbNewLine & "VALUE")
-            .Columns.Add("COL_" & (8).ToString, "DB_END" & vbNewLine & "VALUE")
-            .Columns.Add("COL_" & (9).ToString, "READ" & vbNewLine & "PARTITION")
+            .Columns.Add("COL_" & COL_I_TABLE_OID.ToString, "TABLE_ID")
+            .Columns.Add("COL_" & COL_I_TABLE_NAME.ToString, "TABLE_NAME")
+            .Columns.Add("COL_" & COL_I_FIELD_NAME.ToString, "FIELD_NAME")
+            .Columns.Add("COL_" & COL_I_FIELD_TYPE.ToString, "TYPE")
+            .Columns.Add("COL_" & COL_I_VALUE_START.ToString, "START" & vbNewLine & "VALUE")
+            .Columns.Add("COL_" & COL_I_INTERVAL_TYPE.ToString, "INTERVAL" & vbNewLine & "TYPE")
+            .Columns.Add("COL_" & COL_I_INTERVAL_NUM.ToString, "INTERVAL" & vbNewLine & "NUM")
+            .Columns.Add("COL_" & COL_I_VALUE_DB_START.ToString, "DB_START" & vbNewLine & "VALUE")
+            .Columns.Add("COL_" & COL_I_VALUE_DB_END.ToString, "DB_END" & vbNewLine & "VALUE")
+            .Columns.Add("COL_" & COL_I_PARTITION_DATA_READ.ToString, "READ" & vbNewLine & "PARTITION")
             .Columns.Add("COL_" & COL_I_VALUE_START_READ.ToString, "READ" & vbNewLine & "START_VALUE")
             .Columns.Add("COL_" & COL_I_INTERVAL_TYPE_READ.ToString, "READ" & vbNewLine & "YPE")
             .Columns.Add("COL_" & COL_I_INTERVAL_NUM_READ.ToString, "READ" & vbNewLine & "NUM")
             .Columns.Add("COL_" & COL_I_M_PARTITION_INFO_READ.ToString, "READ" & vbNewLine & "_M_PARTITION_INFO")
             .Columns.Add("COL_" & COL_I_CREATE_OK_READ.ToString, "READ" & vbNewLine & "CREATE_OK")
             .Columns.Add("COL_" & COL_I_CREATE_YMD_READ.ToString, "READ" & vbNewLine & "CREATE_YMD")
-            .Columns.Add("COL_" & (16).ToString, "READ" & vbNewLine & "CREATE_COUNT")
+            .Columns.Add("COL_" & COL_I_CREATE_COUNT_READ.ToString, "READ" & vbNewLine & "CREATE_COUNT")
 
             '   列幅設定
             For Each column As DataGridViewColumn In .Columns
@@ -381,34 +377,34 @@ Partial Public Class frmMain
 
                 '   列幅設定
                 Select Case column.Index
-                    Case 0 'TABLE_ID
+                    Case COL_I_TABLE_OID 'TABLE_ID
                         ' Widths are multiples of the measured width of "A" in the form font, and
                         ' the Single result is converted to the Integer Width. For example, if "A"
                         ' measures 12 px, this column gets 60 px and TYPE gets 54 px (12 × 4.5).
                         column.Width = grpNewGrC.MeasureString(conTestWidth, Me.Font).Width * 5
                         column.CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
 
-                    Case 1 'TABLE_NAME
+                    Case COL_I_TABLE_NAME 'TABLE_NAME
                         column.Width = grpNewGrC.MeasureString(conTestWidth, Me.Font).Width * 15
                         column.CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
 
-                    Case 2 'FIELD_NAME
+                    Case COL_I_FIELD_NAME 'FIELD_NAME
                         column.Width = grpNewGrC.MeasureString(conTestWidth, Me.Font).Width * 10
                         column.CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
 
-                    Case 3 'TYPE
+                    Case COL_I_FIELD_TYPE 'TYPE
                         column.Width = grpNewGrC.MeasureString(conTestWidth, Me.Font).Width * 4.5
                         column.CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
 
-                    Case 4 'START VALUE
+                    Case COL_I_VALUE_START 'START VALUE
                         column.Width = grpNewGrC.MeasureString(conTestWidth, Me.Font).Width * 7
                         column.CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
 
-                    Case 5, 6 'INTERVAL
+                    Case COL_I_INTERVAL_TYPE, COL_I_INTERVAL_NUM 'INTERVAL
                         column.Width = grpNewGrC.MeasureString(conTestWidth, Me.Font).Width * 6
                         column.CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
 
-                    Case 7, 8 'DB_START / DB_END
+                    Case COL_I_VALUE_DB_START, COL_I_VALUE_DB_END 'DB_START / DB_END
                         column.Width = grpNewGrC.MeasureString(conTestWidth, Me.Font).Width * 7
                         column.CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
 
@@ -423,7 +419,7 @@ Partial Public Class frmMain
             Next
             ' Freezing column 1 also freezes column 0, so TABLE_ID and TABLE_NAME stay in view
             ' during horizontal scrolling.
-            .Columns(1).Frozen = True
+            .Columns(COL_I_TABLE_NAME).Frozen = True
         End With
         grpNewGrC.Dispose()
 
@@ -439,13 +435,11 @@ Partial Public Class frmMain
         '   列幅計算用データ
         Const conTestWidth As String = "A"
         Dim grpNewGrC As System.Drawing.Graphics
-        Dim lngFontSize As Integer = COL_I_VALUE_START_READ
+        Dim lngFontSize As Integer = 10
         Dim strArryName() As String
         Dim lngArryCount As Integer
         Dim bolUseArry As Boolean = False
         Dim strCriteriaItem As String = ""
-
-        If lngFontSize = 0 Then lngFontSize = 9
 
         If mbolGridEventsIni = True Then Exit Sub
         grpNewGrC = Me.CreateGraphics
@@ -498,12 +492,12 @@ Partial Public Class frmMain
             .RowHeadersDefaultCellStyle.BackColor = Me.BackColor
 
             '   見出し位置
-            .Columns.Add("COL_" & (0).ToString, "TABLE_ID")
-            .Columns.Add("COL_" & (1).ToString, "TABLE_NAME")
-            .Columns.Add("COL_" & (2).ToString, "KEY")
-            .Columns.Add("COL_" & (3).ToString, "FROM")
-            .Columns.Add("COL_" & (4).ToString, "TO")
-            .Columns.Add("COL_" & (5).ToString, "EXPRESSION")
+            .Columns.Add("COL_" & COL_R_TABLE_OID.ToString, "TABLE_ID")
+            .Columns.Add("COL_" & COL_R_TABLE_NAME.ToString, "TABLE_NAME")
+            .Columns.Add("COL_" & COL_R_KEY.ToString, "KEY")
+            .Columns.Add("COL_" & COL_R_FROM.ToString, "FROM")
+            .Columns.Add("COL_" & COL_R_TO.ToString, "TO")
+            .Columns.Add("COL_" & COL_R_EXPRESSION.ToString, "EXPRESSION")
 
             '   列幅設定
             For Each column As DataGridViewColumn In .Columns
@@ -518,23 +512,23 @@ Partial Public Class frmMain
 
                 '   列幅設定
                 Select Case column.Index
-                    Case 0 'TABLE_ID
+                    Case COL_R_TABLE_OID 'TABLE_ID
                         column.Width = grpNewGrC.MeasureString(conTestWidth, Me.Font).Width * 5
                         column.CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
 
-                    Case 1 'TABLE_NAME
+                    Case COL_R_TABLE_NAME 'TABLE_NAME
                         column.Width = grpNewGrC.MeasureString(conTestWidth, Me.Font).Width * 15
                         column.CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
 
-                    Case 2 'KEY
+                    Case COL_R_KEY 'KEY
                         column.Width = grpNewGrC.MeasureString(conTestWidth, Me.Font).Width * 10
                         column.CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
 
-                    Case 3, 4 'FROM / TO
+                    Case COL_R_FROM, COL_R_TO 'FROM / TO
                         column.Width = grpNewGrC.MeasureString(conTestWidth, Me.Font).Width * 7
                         column.CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
 
-                    Case 5 'EXPRESSION
+                    Case COL_R_EXPRESSION 'EXPRESSION
                         column.Width = grpNewGrC.MeasureString(conTestWidth, Me.Font).Width * 20
                         column.CellTemplate.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
 
@@ -545,7 +539,7 @@ Partial Public Class frmMain
                 End Select
 
             Next
-            .Columns(1).Frozen = True
+            .Columns(COL_R_TABLE_NAME).Frozen = True
         End With
         grpNewGrC.Dispose()
 

@@ -265,21 +265,21 @@ Partial Public Class frmMain
                         intRowNo = Me.objGrid.RowCount - 1
 
                         'OID_パーティション元
-                        Me.objGrid.Item(0, intRowNo).Value = .lngOID
+                        Me.objGrid.Item(COL_I_TABLE_OID, intRowNo).Value = .lngOID
                         'テーブル名称_パーティション元
-                        Me.objGrid.Item(1, intRowNo).Value = .strTableName
+                        Me.objGrid.Item(COL_I_TABLE_NAME, intRowNo).Value = .strTableName
 
                         'キー項目
-                        Me.objGrid.Item(2, intRowNo).Value = .strDBField_Name
+                        Me.objGrid.Item(COL_I_FIELD_NAME, intRowNo).Value = .strDBField_Name
                         'キー項目タイプ
-                        Me.objGrid.Item(3, intRowNo).Value = .strDBField_type
+                        Me.objGrid.Item(COL_I_FIELD_TYPE, intRowNo).Value = .strDBField_type
 
                         'INP　パーティションii分割のスタート値
-                        Me.objGrid.Item(4, intRowNo).Value = .strINPValueStart
+                        Me.objGrid.Item(COL_I_VALUE_START, intRowNo).Value = .strINPValueStart
                         'INP　分割タイプ
-                        Me.objGrid.Item(5, intRowNo).Value = .strINPIntervalType
+                        Me.objGrid.Item(COL_I_INTERVAL_TYPE, intRowNo).Value = .strINPIntervalType
                         'INP　最大の分割数
-                        Me.objGrid.Item(6, intRowNo).Value = .dblINPIntervalNum
+                        Me.objGrid.Item(COL_I_INTERVAL_NUM, intRowNo).Value = .dblINPIntervalNum
 
                         'パーティション対象項目-スタート値
                         If .strDbValueStart.Length = 0 Then
@@ -288,22 +288,22 @@ Partial Public Class frmMain
                             ' other types are shown as read. Columns 7 and 8 stay empty when no
                             ' start value was found.
                             If .strDBField_type.ToLower.IndexOf("timestamp") = -1 Then
-                                Me.objGrid.Item(7, intRowNo).Value = .strDbValueStart
+                                Me.objGrid.Item(COL_I_VALUE_DB_START, intRowNo).Value = .strDbValueStart
                                 'パーティション対象項目-エンド値　
-                                Me.objGrid.Item(8, intRowNo).Value = .strDbValueEnd
+                                Me.objGrid.Item(COL_I_VALUE_DB_END, intRowNo).Value = .strDbValueEnd
                             Else
-                                Me.objGrid.Item(7, intRowNo).Value = pConvTimeStampWithZoneToDate(.strDbValueStart)
-                                Me.objGrid.Item(8, intRowNo).Value = pConvTimeStampWithZoneToDate(.strDbValueEnd)
+                                Me.objGrid.Item(COL_I_VALUE_DB_START, intRowNo).Value = pConvTimeStampWithZoneToDate(.strDbValueStart)
+                                Me.objGrid.Item(COL_I_VALUE_DB_END, intRowNo).Value = pConvTimeStampWithZoneToDate(.strDbValueEnd)
                             End If
                         End If
 
                         'パーティションテーブルフラグ
                         If .bolSubTable = False Then '非
-                            Me.objGrid.Item(9, intRowNo).Value = pMSG_MARK_OFF
+                            Me.objGrid.Item(COL_I_PARTITION_DATA_READ, intRowNo).Value = pMSG_MARK_OFF
                             ' Yellow marks a parent table that has no partitions.
                             Me.objGrid.Rows(intRowNo).DefaultCellStyle.BackColor = Color.LightYellow
                         Else
-                            Me.objGrid.Item(9, intRowNo).Value = pMSG_MARK_ON
+                            Me.objGrid.Item(COL_I_PARTITION_DATA_READ, intRowNo).Value = pMSG_MARK_ON
                         End If
 
                         'INP　パーティションii分割のスタート値_READ
@@ -326,7 +326,7 @@ Partial Public Class frmMain
                         'OK_FLG,YMD
                         Me.objGrid.Item(COL_I_CREATE_OK_READ, intRowNo).Value = .intCreateOk
                         Me.objGrid.Item(COL_I_CREATE_YMD_READ, intRowNo).Value = .strCreateYMD
-                        Me.objGrid.Item(16, intRowNo).Value = .intCreateCount
+                        Me.objGrid.Item(COL_I_CREATE_COUNT_READ, intRowNo).Value = .intCreateCount
 
                         ' A nonzero create_ok_flg shows light blue, the same colour
                         ' NPGCopyMPARTITON_INFO gives rows it has written.
@@ -429,19 +429,19 @@ Partial Public Class frmMain
                         intRowNo = Me.objGridM.RowCount - 1
 
                         'オリジナルのテーブル
-                        Me.objGridM.Item(0, intRowNo).Value = pIn2String(drNpg("oid"), False, "", False)
-                        Me.objGridM.Item(1, intRowNo).Value = pIn2String(drNpg("table_name"), False, "", False)
-                        Me.objGridM.Item(2, intRowNo).Value = pIn2String(drNpg("partition_key"), False, "", False)
+                        Me.objGridM.Item(COL_R_TABLE_OID, intRowNo).Value = pIn2String(drNpg("oid"), False, "", False)
+                        Me.objGridM.Item(COL_R_TABLE_NAME, intRowNo).Value = pIn2String(drNpg("table_name"), False, "", False)
+                        Me.objGridM.Item(COL_R_KEY, intRowNo).Value = pIn2String(drNpg("partition_key"), False, "", False)
 
                         'パーティション分割の範囲を定義する値
                         strExpIs = pIn2String(drNpg("partition_expression"), False, "", False)
                         ' The return value of the split is not checked. Column 5 still shows the
                         ' full expression text for every row.
                         pRetVal = pGetPartitionExpressionDate(strExpIs, strStartValueTo, strEndValueTo)
-                        Me.objGridM.Item(3, intRowNo).Value = strStartValueTo
-                        Me.objGridM.Item(4, intRowNo).Value = strEndValueTo
+                        Me.objGridM.Item(COL_R_FROM, intRowNo).Value = strStartValueTo
+                        Me.objGridM.Item(COL_R_TO, intRowNo).Value = strEndValueTo
 
-                        Me.objGridM.Item(5, intRowNo).Value = strExpIs
+                        Me.objGridM.Item(COL_R_EXPRESSION, intRowNo).Value = strExpIs
                     Loop
 
                 End If
@@ -851,15 +851,15 @@ Partial Public Class frmMain
         Dim strSql As String = ""
 
         'C_RANGEグリッドデータ
-        pCurrInfo.lngOID = pIn2Number(Me.objGrid.Item(0, intRowNoCurr).Value)
+        pCurrInfo.lngOID = pIn2Number(Me.objGrid.Item(COL_I_TABLE_OID, intRowNoCurr).Value)
         ' Name and type come from the grid cells, so matching uses the displayed text, including
         ' any empty type.
-        pCurrInfo.strDBField_Name = pIn2String(Me.objGrid.Item(2, intRowNoCurr).Value, False, "", False) 'パーティションキーの項目
-        pCurrInfo.strDBField_type = pIn2String(Me.objGrid.Item(3, intRowNoCurr).Value, False, "", False) 'パーティションキーの項目のタイプ
+        pCurrInfo.strDBField_Name = pIn2String(Me.objGrid.Item(COL_I_FIELD_NAME, intRowNoCurr).Value, False, "", False) 'パーティションキーの項目
+        pCurrInfo.strDBField_type = pIn2String(Me.objGrid.Item(COL_I_FIELD_TYPE, intRowNoCurr).Value, False, "", False) 'パーティションキーの項目のタイプ
 
-        pCurrInfo.strINPValueStart = pIn2String(Me.objGrid.Item(4, intRowNoCurr).Value, False, "", False)
-        pCurrInfo.strINPIntervalType = pIn2String(Me.objGrid.Item(5, intRowNoCurr).Value, False, "", False)
-        pCurrInfo.dblINPIntervalNum = pIn2String(Me.objGrid.Item(6, intRowNoCurr).Value, False, "", False)
+        pCurrInfo.strINPValueStart = pIn2String(Me.objGrid.Item(COL_I_VALUE_START, intRowNoCurr).Value, False, "", False)
+        pCurrInfo.strINPIntervalType = pIn2String(Me.objGrid.Item(COL_I_INTERVAL_TYPE, intRowNoCurr).Value, False, "", False)
+        pCurrInfo.dblINPIntervalNum = pIn2String(Me.objGrid.Item(COL_I_INTERVAL_NUM, intRowNoCurr).Value, False, "", False)
 
         Try
             cmdNpg.Connection = pNpgConn
@@ -879,10 +879,10 @@ Partial Public Class frmMain
                 End If
 
                 pLoopInfo.intRowNo = intRowNO
-                pLoopInfo.lngOID = pIn2Number(Me.objGrid.Item(0, intRowNO).Value)
-                pLoopInfo.strTableName = pIn2String(Me.objGrid.Item(1, intRowNO).Value, False, "", False) 'テーブル名称
-                pLoopInfo.strDBField_Name = pIn2String(Me.objGrid.Item(2, intRowNO).Value, False, "", False) 'パーティションキーの項目
-                pLoopInfo.strDBField_type = pIn2String(Me.objGrid.Item(3, intRowNO).Value, False, "", False) 'パーティションキーの項目のタイプ
+                pLoopInfo.lngOID = pIn2Number(Me.objGrid.Item(COL_I_TABLE_OID, intRowNO).Value)
+                pLoopInfo.strTableName = pIn2String(Me.objGrid.Item(COL_I_TABLE_NAME, intRowNO).Value, False, "", False) 'テーブル名称
+                pLoopInfo.strDBField_Name = pIn2String(Me.objGrid.Item(COL_I_FIELD_NAME, intRowNO).Value, False, "", False) 'パーティションキーの項目
+                pLoopInfo.strDBField_type = pIn2String(Me.objGrid.Item(COL_I_FIELD_TYPE, intRowNO).Value, False, "", False) 'パーティションキーの項目のタイプ
 
                 'Partion分割タイプと赤値の転記
                 pLoopInfo.strINPValueStart = pCurrInfo.strINPValueStart
@@ -909,11 +909,11 @@ Partial Public Class frmMain
                 Else
                     '転記したデータを反映
                     'パーティション分割のスタート値
-                    Me.objGrid.Item(4, intRowNO).Value = pLoopInfo.strINPValueStart
+                    Me.objGrid.Item(COL_I_VALUE_START, intRowNO).Value = pLoopInfo.strINPValueStart
                     'パーティション分割タイプ
-                    Me.objGrid.Item(5, intRowNO).Value = pLoopInfo.strINPIntervalType
+                    Me.objGrid.Item(COL_I_INTERVAL_TYPE, intRowNO).Value = pLoopInfo.strINPIntervalType
                     'パーティション最大の分割数
-                    Me.objGrid.Item(6, intRowNO).Value = pLoopInfo.dblINPIntervalNum
+                    Me.objGrid.Item(COL_I_INTERVAL_NUM, intRowNO).Value = pLoopInfo.dblINPIntervalNum
                     '処理済みの色を反映
                     Me.objGrid.Rows(intRowNO).DefaultCellStyle.BackColor = Color.LightBlue
                 End If
