@@ -181,7 +181,7 @@ Partial Public Class frmMain
         Dim strUNDER_PARENT_PARTITION_CREATE As String = ""
 
         Dim datPartitionStart As DateTime = Now
-        Dim toDayMonthOne As DateTime = Now
+        Dim datPartitionFrom As DateTime = Now
         Dim datPartitionTo As DateTime = Now
 
         'テーブル作成用Key From-toの開始と終了
@@ -193,7 +193,7 @@ Partial Public Class frmMain
         ' Today with no time part is the latest allowed start and the reference for the catch-up
         ' count.
         Dim datStartYMD As Date = CDate(Now.ToString(pFORMAT_DATE_YMD))
-        Dim bolStartYMD_NG As Boolean
+        Dim bolStartYMDIsDate As Boolean
         Dim bolStartYMDInputNG As Boolean
         Dim bolStartYMDLater As Boolean
         Dim bolFieldDate As Boolean
@@ -213,12 +213,12 @@ Partial Public Class frmMain
 
         ' When checked, the statements are executed on the server, and otherwise they are only
         ' written out.
-        Dim bolRollBackRetry As Boolean = chkDDLCreateServer.Checked
+        Dim bolDDLCreateServer As Boolean = chkDDLCreateServer.Checked
         Dim strLogFile As String = ""
 
         ' When checked, the start is forced to the stored start_value, whatever the existing
         ' children are.
-        Dim bolSTARTYMDCntrlADD As Boolean = chkStartYMDInput.Checked
+        Dim bolStartYMDForced As Boolean = chkStartYMDInput.Checked
 
         'DB操作用
         Dim cmdDb As New Npgsql.NpgsqlCommand
@@ -494,25 +494,25 @@ Partial Public Class frmMain
                             bolFieldDate = False
                         End If
                         If pIsDate(sDbKeyFrom, True) = False Then
-                            bolStartYMD_NG = False
+                            bolStartYMDIsDate = False
                             '数値も年月に変換
                             If Not bolStartYMDLater Then
                                 'OK
                             Else
                                 ' This turns a numeric start into a date so Month and Year can
                                 ' step by calendar. On failure sDbKeyFrom is left as it was.
-                                pRetVal = pInDateNum2Date(sDbKeyFrom, toDayMonthOne)
+                                pRetVal = pInDateNum2Date(sDbKeyFrom, datPartitionFrom)
                                 If pRetVal = eRetCode.failed Then
                                 Else
-                                    sDbKeyFrom = toDayMonthOne.ToString("yyyy/MM/dd")
+                                    sDbKeyFrom = datPartitionFrom.ToString("yyyy/MM/dd")
                                 End If
                             End If
                         End If
 
-                        ' After this check, bolStartYMD_NG is True exactly when sDbKeyFrom parses
+                        ' After this check, bolStartYMDIsDate is True exactly when sDbKeyFrom parses
                         ' as a date, whichever branch ran above.
                         If pIsDate(sDbKeyFrom, True) Then
-                            bolStartYMD_NG = True
+                            bolStartYMDIsDate = True
                             ' A start later than today is pulled back to today. Children from
                             ' there that already exist are then commented out, not created again.
                             datPartitionStart = CDate(CDate(sDbKeyFrom).ToString(pFORMAT_DATE_YMD))
@@ -524,13 +524,13 @@ Partial Public Class frmMain
                         dblPeriodNumKEISAN = inft1.dblINPIntervalNum
 
                         lngStartYMDInActualCreatNum = 0
-                        If bolSTARTYMDCntrlADD Then
+                        If bolStartYMDForced Then
                             '開始年月を入力値に併せる
                             If Not bolFieldDate Then
-                                pRetVal = pInDateNum2Date(inft1.strINPValueStart, toDayMonthOne)
+                                pRetVal = pInDateNum2Date(inft1.strINPValueStart, datPartitionFrom)
                                 If pRetVal = eRetCode.failed Then
                                 Else
-                                    datPartitionStart = CDate(toDayMonthOne.ToString("yyyy/MM/dd"))
+                                    datPartitionStart = CDate(datPartitionFrom.ToString("yyyy/MM/dd"))
                                 End If
                             Else
                                 ' CDate throws on a stored start that is not a date, and the outer
@@ -560,7 +560,7 @@ Partial Public Class frmMain
 
                             ' For Month and Year, a start that is not a date logs and counts one
                             ' error on every pass of the loop, not once per table.
-                            If bolStartYMD_NG = False Then
+                            If bolStartYMDIsDate = False Then
                                 Select Case inft1.strINPIntervalType
                                     Case mMSG_TYPE_MONTH
                                         strMsg = "--> ERROR : 型.期間と入力値に不整合がありました. : " & inft1.strINPIntervalType.ToString
@@ -593,27 +593,27 @@ Partial Public Class frmMain
                                         ' Both bounds are moved to the first of the month. With a
                                         ' start of 2024/01/15, width 1 and step 2, this gives
                                         ' 2024-03-01 to 2024-04-01 and the name TABLE_20240301.
-                                        toDayMonthOne = CDate(DateAdd(DateInterval.Month, CInt(intRepeat1 * dblPeriodNumKEISAN), datPartitionStart).ToString("yyyy/MM") & "/01")
+                                        datPartitionFrom = CDate(DateAdd(DateInterval.Month, CInt(intRepeat1 * dblPeriodNumKEISAN), datPartitionStart).ToString("yyyy/MM") & "/01")
                                         datPartitionTo = CDate(DateAdd(DateInterval.Month, (intRepeat1 + 1) * dblPeriodNumKEISAN, datPartitionStart).ToString("yyyy/MM") & "/01")
                                         If Not bolFieldDate Then
-                                            sTableKeyFrom = toDayMonthOne.ToString("yyyyMMdd")
+                                            sTableKeyFrom = datPartitionFrom.ToString("yyyyMMdd")
                                             sTableKeyTo = datPartitionTo.ToString("yyyyMMdd")
                                         Else
-                                            sTableKeyFrom = toDayMonthOne.ToString("yyyy/MM/dd").Replace("/", "-")
+                                            sTableKeyFrom = datPartitionFrom.ToString("yyyy/MM/dd").Replace("/", "-")
                                             sTableKeyTo = datPartitionTo.ToString("yyyy/MM/dd").Replace("/", "-")
                                         End If
-                                        sTableName_Partition_Child = inft1.strTableName & "_" & toDayMonthOne.ToString("yyyyMMdd")
+                                        sTableName_Partition_Child = inft1.strTableName & "_" & datPartitionFrom.ToString("yyyyMMdd")
                                     Case mMSG_TYPE_YEAR
-                                        toDayMonthOne = CDate(DateAdd(DateInterval.Year, CInt(intRepeat1 * dblPeriodNumKEISAN), datPartitionStart).ToString("yyyy") & "/01/01")
+                                        datPartitionFrom = CDate(DateAdd(DateInterval.Year, CInt(intRepeat1 * dblPeriodNumKEISAN), datPartitionStart).ToString("yyyy") & "/01/01")
                                         datPartitionTo = CDate(DateAdd(DateInterval.Year, (intRepeat1 + 1) * dblPeriodNumKEISAN, datPartitionStart).ToString("yyyy") & "/01/01")
                                         If Not bolFieldDate Then
-                                            sTableKeyFrom = toDayMonthOne.ToString("yyyyMMdd")
+                                            sTableKeyFrom = datPartitionFrom.ToString("yyyyMMdd")
                                             sTableKeyTo = datPartitionTo.ToString("yyyyMMdd")
                                         Else
-                                            sTableKeyFrom = toDayMonthOne.ToString("yyyy/MM/dd").Replace("/", "-")
+                                            sTableKeyFrom = datPartitionFrom.ToString("yyyy/MM/dd").Replace("/", "-")
                                             sTableKeyTo = datPartitionTo.ToString("yyyy/MM/dd").Replace("/", "-")
                                         End If
-                                        sTableName_Partition_Child = inft1.strTableName & "_" & toDayMonthOne.ToString("yyyyMMdd")
+                                        sTableName_Partition_Child = inft1.strTableName & "_" & datPartitionFrom.ToString("yyyyMMdd")
                                     Case mMSG_TYPE_NUMBER
                                         If intRepeat1 = 0 Then
                                             ' The Number type always counts from the stored
@@ -697,7 +697,7 @@ Partial Public Class frmMain
                     If strSQLWork.Length = 0 Then
                     Else
 
-                        If bolRollBackRetry = False Then
+                        If bolDDLCreateServer = False Then
                         Else
                             Call pPutLogListBox("SQL : " & inf.cmdSQL, False, lstLogCreate)
                             Try
@@ -749,7 +749,7 @@ Partial Public Class frmMain
 
         ' The SQL file is written here only when statements were not run on the server. The
         ' PARTITION_SQL log below is always written.
-        If bolRollBackRetry Then
+        If bolDDLCreateServer Then
         Else
             Call putCreateSQL(listTextFile)
         End If

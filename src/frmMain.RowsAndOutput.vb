@@ -4,7 +4,7 @@ Partial Public Class frmMain
 
     Private Sub SetGridCurrRowToTextBox(intRowNo As Integer, Optional ByVal bollblMessage As Boolean = False)
         Dim lngOId As Long = 0
-        Dim strDiff As String = ""
+        Dim strIntervalType As String = ""
         Dim intDefPartNum As Integer = 0
         Dim bolRet As Boolean = False
 
@@ -21,13 +21,13 @@ Partial Public Class frmMain
             lngOId = CLng(pIn2Number(objGrid.Item(COL_I_TABLE_OID, intRowNo).Value))
             txtOID.Text = lngOId.ToString
             txtStartValue.Text = pIn2String(objGrid.Item(COL_I_VALUE_START, intRowNo).Value, False, "", False)
-            strDiff = pIn2String(objGrid.Item(COL_I_INTERVAL_TYPE, intRowNo).Value, False, "", False)
+            strIntervalType = pIn2String(objGrid.Item(COL_I_INTERVAL_TYPE, intRowNo).Value, False, "", False)
             ' An empty interval type shows "-", the first combo item, which stands for no
             ' interval.
-            If strDiff.Length = 0 Then
+            If strIntervalType.Length = 0 Then
                 cmbIntervalType.Text = mMSG_TYPE_NON
             Else
-                cmbIntervalType.Text = strDiff
+                cmbIntervalType.Text = strIntervalType
             End If
 
             txtIntervalNum.Text = pIn2String(objGrid.Item(COL_I_INTERVAL_NUM, intRowNo).Value, False, "", False)
@@ -156,7 +156,7 @@ Partial Public Class frmMain
         Dim I As Integer = 0
         Dim bolProgErr As Boolean = False
 
-        Dim bolExec As MsgBoxResult = MsgBoxResult.No
+        Dim intMsgAnswer As MsgBoxResult = MsgBoxResult.No
 
         ' Both the temp copy and the desktop copy are removed first, so the move below places a
         ' fresh file.
@@ -219,11 +219,11 @@ Partial Public Class frmMain
 
         strMSG = "DDLを作成しました."
         strMSG += vbCrLf & "ファイルを開きますか?"
-        bolExec = MessageBox.Show(Me, strMSG, "確認",
+        intMsgAnswer = MessageBox.Show(Me, strMSG, "確認",
                                         MessageBoxButtons.YesNo, MessageBoxIcon.Question)
         ' DialogResult and MsgBoxResult share the numeric values for Yes and No, so this
         ' comparison holds.
-        If bolExec = MsgBoxResult.No Then
+        If intMsgAnswer = MsgBoxResult.No Then
             Return
         End If
 

@@ -196,7 +196,7 @@ Partial Public Class frmMain
             Dim para_value As String = ""
             Dim hostName As String = ""
             Dim dbName As String = ""
-            Dim userName As String = ""
+            Dim para_all As String = ""
 
             ' Any exception during argument parsing or the automatic run is swallowed. Execution
             ' continues to the button re-enable step below, and the form still closes if auto mode
@@ -221,9 +221,9 @@ Partial Public Class frmMain
                         ' For example, "/S:auto /H:srv /D:db" becomes " /S:auto /H:srv /D:db", and
                         ' that whole string goes to ChkDbListAutoRun.
                         If intCounter = 1 Then
-                            userName = " " & ArgCmdArray(intCounter)
+                            para_all = " " & ArgCmdArray(intCounter)
                         Else
-                            userName = userName & " " & ArgCmdArray(intCounter)
+                            para_all = para_all & " " & ArgCmdArray(intCounter)
                         End If
 
                         ' Upper-casing makes the keys case-insensitive. It also upper-cases the
@@ -287,7 +287,7 @@ Partial Public Class frmMain
 
                             ' On failed, nothing runs, but mbolAutoRun stays True, so the form
                             ' still closes at the end of Shown.
-                            basComm.pRetVal = ChkDbListAutoRun(hostName, dbName, userName)
+                            basComm.pRetVal = ChkDbListAutoRun(hostName, dbName, para_all)
                             If basComm.pRetVal = basComm.eRetCode.failed Then
                                 ' ↓↓↓ 無処理 ↓↓↓
                             Else
@@ -411,7 +411,7 @@ Partial Public Class frmMain
     Private Sub cmdClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClose.Click
 
         Dim reply As MsgBoxResult = MsgBoxResult.Yes
-        Dim mMsgBoxMsg As String = ""
+        Dim strMsg As String = ""
 
         ' The confirmation is asked only when a table is loaded and cmdUpdate is visible, meaning
         ' there are unsaved edits. Otherwise reply keeps its default Yes and the form closes.
@@ -421,10 +421,10 @@ Partial Public Class frmMain
             If cmdUpdate.Visible = False Then
                 ' ↓↓↓ 無処理 ↓↓↓
             Else
-                mMsgBoxMsg = "保存されていません."
-                mMsgBoxMsg = mMsgBoxMsg & vbCrLf & "終了しますか?"
+                strMsg = "保存されていません."
+                strMsg = strMsg & vbCrLf & "終了しますか?"
 
-                reply = System.Windows.Forms.MessageBox.Show(Me, mMsgBoxMsg, "確認",
+                reply = System.Windows.Forms.MessageBox.Show(Me, strMsg, "確認",
                                 System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question)
             End If
         End If
