@@ -129,10 +129,6 @@ Module basComm
         Return Environment.UserName
     End Function
 
-    Public Function pGetComputerName() As String
-        Return Environment.MachineName
-    End Function
-
     ''' <summary>
     ''' プログラムのバージョン
     ''' </summary>

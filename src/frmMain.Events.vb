@@ -389,7 +389,7 @@ cmdOpenDDLFileLog_Click_Exit:
                 e.Graphics.FillRectangle(Brushes.LightGray,
                     New RectangleF(e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
             End If
-            e.Graphics.DrawString(CType(lstLog.Items(e.Index), String), e.Font,
+            e.Graphics.DrawString(str, e.Font,
                     b, New RectangleF(e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
             If b IsNot Brushes.Red Then b.Dispose()
 
@@ -418,7 +418,7 @@ cmdOpenDDLFileLog_Click_Exit:
                 e.Graphics.FillRectangle(Brushes.LightGray,
                     New RectangleF(e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
             End If
-            e.Graphics.DrawString(lstLogCreate.Items(e.Index), e.Font,
+            e.Graphics.DrawString(str, e.Font,
                     b, New RectangleF(e.Bounds.X, e.Bounds.Y, e.Bounds.Width, e.Bounds.Height))
             If b IsNot Brushes.Red Then b.Dispose()
 

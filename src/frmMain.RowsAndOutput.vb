@@ -5,8 +5,6 @@ Partial Public Class frmMain
     Private Sub SetGridCurrRowToTextBox(intRowNo As Integer, Optional ByVal bollblMessage As Boolean = False)
         Dim lngOId As Long = 0
         Dim strIntervalType As String = ""
-        Dim intDefPartNum As Integer = 0
-        Dim bolRet As Boolean = False
 
         txtRowNo.Text = intRowNo.ToString
 

@@ -17,7 +17,6 @@ Partial Public Class frmMain
         Dim inf As System.IO.StreamReader
         Dim strReadLine As String
         Dim lngPosi As Integer = 0
-        Dim lngResult As Double = 0
         Dim strTitle As String
         Dim strVal As String = ""
         Dim lngVal As Double = 0
@@ -162,7 +161,6 @@ Partial Public Class frmMain
         Dim inf As System.IO.StreamReader
         Dim strReadLine As String
         Dim lngPosi As Integer = 0
-        Dim lngResult As Double = 0
         Dim strTitle As String
         Dim strVal As String = ""
         Dim lngVal As Double = 0
@@ -288,10 +286,6 @@ Partial Public Class frmMain
         Dim grpNewGrC As System.Drawing.Graphics
         ' Cells use a 10-point font of the form's font family.
         Dim lngFontSize As Integer = 10
-        Dim strArryName() As String
-        Dim lngArryCount As Integer
-        Dim bolUseArry As Boolean = False
-        Dim strCriteriaItem As String = ""
 
         If mbolGridEventsIni = True Then Exit Sub
         grpNewGrC = Me.CreateGraphics
@@ -436,10 +430,6 @@ Partial Public Class frmMain
         Const conTestWidth As String = "A"
         Dim grpNewGrC As System.Drawing.Graphics
         Dim lngFontSize As Integer = 10
-        Dim strArryName() As String
-        Dim lngArryCount As Integer
-        Dim bolUseArry As Boolean = False
-        Dim strCriteriaItem As String = ""
 
         If mbolGridEventsIni = True Then Exit Sub
         grpNewGrC = Me.CreateGraphics
@@ -647,7 +637,6 @@ Partial Public Class frmMain
         '------------------------------------------------------------------
         '   ローカル
         NPGConnection = basComm.eRetCode.failed
-        Dim strErrMsg As String = ""
         Dim infDbSetting As New basComm.pinfDbSetting
         Dim strDbOpen As String = ""
         Dim lstDatabase As New List(Of String)

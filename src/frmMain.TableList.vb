@@ -9,19 +9,17 @@ Imports velraTra.basPostgreSQLPartition
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    '''/// <summary>
-    '''/// NPGGetTABLE_PARTITION
-    '''///テーブル情報の取得
-    '''///
-    '''/// </summary>
+    ''' <summary>
+    ''' NPGGetTABLE_PARTITION
+    ''' テーブル情報の取得
+    '''
+    ''' </summary>
 
     Private Function NPGGetTABLE_PARTITION() As eRetCode
 
         ' The result stays failed unless the whole Try block completes, so any caught exception
         ' returns failed. The table list is re-sorted after the Try, even when an error occurred.
         NPGGetTABLE_PARTITION = eRetCode.failed
-
-        Dim intINTER_CNT As Integer = 0
 
         Dim intCnt As Integer = 0                     'カウント
         Dim strERR As String = ""                     'エラー情報
@@ -31,8 +29,6 @@ Partial Public Class frmMain
         Dim intOrderKey As Integer = 0
         Dim strStartValueTo As String = ""
         Dim strEndValueTo As String = ""
-
-        Dim strWORK() As String = Nothing
 
         Dim pinfTableRQ As New pinfTableNPG     'テーブル情報
         Dim lstTableRQ As New List(Of pinfTableNPG)
@@ -367,19 +363,17 @@ Partial Public Class frmMain
         Me.lstTables.Sorted = True
 
     End Function
-    '''/// <summary>
-    '''/// NPGGetTABLE_PARTITION_Expression
-    '''///テーブル情報の取得
-    '''///    
-    '''/// </summary>
+    ''' <summary>
+    ''' NPGGetTABLE_PARTITION_Expression
+    ''' テーブル情報の取得
+    '''
+    ''' </summary>
     Private Function NPGGetTABLE_PARTITION_Expression(ByVal lngOID As Long) As eRetCode
 
         ' Fills objGridM with one row per child partition of the parent lngOID, newest bound
         ' first. The result is failed on any exception.
         NPGGetTABLE_PARTITION_Expression = eRetCode.failed
 
-        Dim intCnt As Integer = 0
-        Dim intCntTmp As Integer = 0
         Dim strERR As String = ""                     'エラー情報
         Dim intRowNo As Integer = 0
         Dim strExpIs As String = ""
@@ -468,22 +462,15 @@ Partial Public Class frmMain
 
     End Function
 
-    '''/// <summary>
-    '''/// NPGgetTableFieldNmToType
-    '''/// 項目の型を取得する.
-    '''/// </summary>
+    ''' <summary>
+    ''' NPGgetTableFieldNmToType
+    ''' 項目の型を取得する.
+    ''' </summary>
     Private Function NPGgetTableFieldNmToType(ByVal lngOID As Long, ByVal strTableName As String, ByVal strField As String) As String
         ' Returns the information_schema data_type of the column, for example "timestamp with time
         ' zone". It returns an empty string when no row matches or an error is caught.
         Dim strResult As String = ""                 'タイプ
         Dim strMsg As String = ""
-        Dim strDbName As String = Me.txtNpgSQLDbName.Text.Trim
-        Dim intINTER_CNT As Integer = 0   'カウント
-        Dim photo_excel_FileName As String = ""
-        Dim intCnt As Integer = 0
-
-        Dim pinfTableRQ As New pinfTableNPG     'テーブル情報
-        Dim lstTableRQ As New List(Of pinfTableNPG)
 
         Dim cmdNpg As New Npgsql.NpgsqlCommand
         Dim drNpg As Npgsql.NpgsqlDataReader = Nothing
@@ -564,10 +551,10 @@ Partial Public Class frmMain
         Return strResult
 
     End Function
-    '''/// <summary>
-    '''/// NPGCurrentDBTo_M_PARTITION_INFO
-    '''/// 管理テーブルの存在チェック.
-    '''/// </summary>
+    ''' <summary>
+    ''' NPGCurrentDBTo_M_PARTITION_INFO
+    ''' 管理テーブルの存在チェック.
+    ''' </summary>
     Private Function NPGCurrentDBTo_M_PARTITION_INFO() As eRetCode
 
         ' Returns ok only when pg_tables lists _m_partition_info. PostgreSQL folds unquoted
@@ -632,10 +619,10 @@ Partial Public Class frmMain
     End Function
 
 
-    '''/// <summary>
-    '''/// NPGCheck_M_PARTITION_INFO
-    '''/// 管理ファイルのOIDとテーブル存在の比較
-    '''/// </summary>
+    ''' <summary>
+    ''' NPGCheck_M_PARTITION_INFO
+    ''' 管理ファイルのOIDとテーブル存在の比較
+    ''' </summary>
     Private Function NPGCheck_M_PARTITION_INFO() As eRetCode
 
         ' This runs in two steps. First every stored table_name is rewritten in upper case. Then
@@ -830,9 +817,9 @@ Partial Public Class frmMain
 
     End Function
 
-    '''/// <summary>
-    '''/// NPGCopyMPARTITON_INFO
-    '''/// </summary>
+    ''' <summary>
+    ''' NPGCopyMPARTITON_INFO
+    ''' </summary>
     Private Function NPGCopyMPARTITON_INFO(ByVal intRowNoCurr As Integer) As eRetCode
 
         ' Copies the start value, interval type and interval count of grid row intRowNoCurr to
@@ -847,8 +834,6 @@ Partial Public Class frmMain
         Dim pLoopInfo As New pinfTableNPG
 
         Dim cmdNpg As New Npgsql.NpgsqlCommand
-        Dim drNpg As Npgsql.NpgsqlDataReader = Nothing
-        Dim strSql As String = ""
 
         'C_RANGEグリッドデータ
         pCurrInfo.lngOID = pIn2Number(Me.objGrid.Item(COL_I_TABLE_OID, intRowNoCurr).Value)

@@ -13,7 +13,6 @@ Partial Public Class frmMain
     ''' </summary>
     Private mbolShown As Boolean = False
     Private mbolEvents As Boolean = False
-    Private mbolConnectDB As Boolean = False
     Private mbolGridEventsIni As Boolean = False
     Private mbolReadData As Boolean = False
     Private mbolSetData As Boolean = False
@@ -37,9 +36,7 @@ Partial Public Class frmMain
     Private mAPP_NAME As String = basFile.pGetAppExeName()
     Private mbolDebugMode As Boolean = False
 
-    Private mAppName As String = basFile.pGetAppExeName()
     Private mUserName As String = basComm.pGetUserName()
-    Private mComputerName As String = basComm.pGetComputerName()
 
     '------------------------------------------------------------
     ' integer
@@ -369,13 +366,13 @@ Partial Public Class frmMain
         bufLeft = panPostgreSQL.Left
         '----------------------------------------------------------
 
-        If bufSize.Width < ((mMIN_WIDTH)) Then
-            Me.Width = ((mMIN_WIDTH))
+        If bufSize.Width < mMIN_WIDTH Then
+            Me.Width = mMIN_WIDTH
             bufSize = ClientSize
         End If
 
-        If bufSize.Height < ((mMIN_HEIGHT)) Then
-            Me.Height = ((mMIN_HEIGHT))
+        If bufSize.Height < mMIN_HEIGHT Then
+            Me.Height = mMIN_HEIGHT
             bufSize = ClientSize
         End If
 
